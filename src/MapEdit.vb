@@ -154,10 +154,6 @@ Module MapEdit
 	Public Declare Function GetCursorPos Lib "user32" (ByRef lpPoint As POINTAPI) As Integer
 	Public Declare Function ScreenToClient Lib "user32" (ByVal hwnd As Integer, ByRef lpPoint As POINTAPI) As Integer
 	Public Declare Function GetForegroundWindow Lib "user32" () As Integer
-	Public Declare Function GetTickCount Lib "kernel32" () As Integer
-	Public Declare Function FindFirstFile Lib "kernel32.dll" Alias "FindFirstFileA" (ByVal lpFileName As String, ByRef lpFindFileData As WIN32_FIND_DATA) As Integer
-	Public Declare Function FindNextFile Lib "kernel32.dll" Alias "FindNextFileA" (ByVal hFindFile As Integer, ByRef lpFindFileData As WIN32_FIND_DATA) As Integer
-	Public Declare Function FindClose Lib "kernel32.dll" (ByVal hFindFile As Integer) As Integer
 
 	'リフレッシュブロック
 	Public RefreshBlock As Boolean = False
@@ -379,6 +375,7 @@ Module MapEdit
 			System.Threading.Thread.Sleep(WaitSecond)
 		End If
 		Title.Hide()
+		System.Windows.Forms.Application.Run(frmMain)
 	End Sub
 
 	'新規マップを作成
@@ -1105,7 +1102,7 @@ Module MapEdit
 		TC.SelectTerrain(MapData(LAYER_BASE, 1, 1, TERRAIN_TYPE), MapData(LAYER_BASE, 1, 1, TERRAIN_NUM), MODE_INITIALIZE)
 
 		With frmMain.cboTerrainList
-			For X = 1 To .Items.Count
+			For X = 0 To .Items.Count - 1
 				If VB6.GetItemString(frmMain.cboTerrainList, X) = TDList.Name(MapData(LAYER_BASE, 1, 1, TERRAIN_TYPE)) Then
 					.SelectedIndex = X
 					Exit For
@@ -1176,7 +1173,7 @@ ErrorHandler:
 		' the path becomes empty and SetupBackground searches only the application folder.
 		If Dir(MapBitmapPath, FileAttribute.Directory) = "" And InStr(MapBitmapPath, "\") > 2 Then
 			X = Len(MapPath)
-			Do While Mid(MapPath, X, 1) <> "\"
+			Do While Mid(MapPath, X, 1) Like "[!\/]"
 				X = X - 1
 			Loop
 			MapBitmapPath = Left(MapPath, X) & "Bitmap\Map\"
@@ -1378,6 +1375,47 @@ ErrorHandler:
 	End Sub
 
 	'=========================================================================
+	'       地形選択ウィンドウの並び（SelectConfig.txt）の保存
+	'=========================================================================
+	Public Sub SaveSelectConfig()
+		Dim X As Short, Y As Short, Band As Short
+		Dim ConfigPath As String
+		Dim FileObj As New System.Windows.Forms.SaveFileDialog
+		Dim SW As System.IO.StreamWriter
+
+		' The layout goes to the chip folder that MakeTerrainList reads it from: the program's
+		' Bitmap\Map\<bitmap>\, or the one under MapBitmapPath for a "(ローカル)" entry.
+		If Right(VB6.GetItemString(frmMain.cboTerrainList, CurrentTerrain), 6) = "(ローカル)" Then
+			ConfigPath = MapBitmapPath & "\" & TDList.Bitmap(TC.GetOrderID(CurrentTerrain)) & "\"
+		Else
+			ConfigPath = My.Application.Info.DirectoryPath & "\Bitmap\Map\" & TDList.Bitmap(TC.GetOrderID(CurrentTerrain)) & "\"
+		End If
+		System.IO.Directory.CreateDirectory(ConfigPath)
+
+		FileObj.Title = "地形選択ウィンドウの並びを保存"
+		FileObj.InitialDirectory = ConfigPath
+		FileObj.Filter = "SelectConfig.txt|SelectConfig.txt"
+		FileObj.FileName = "SelectConfig.txt"
+		FileObj.OverwritePrompt = True
+		If FileObj.ShowDialog() = System.Windows.Forms.DialogResult.Cancel Then Exit Sub
+
+		' One line of six chip numbers for each map row: the six-column bands from left to right,
+		' each from top to bottom, so that every eight lines make one page. An empty top cell
+		' writes NO_FILE, the reader's empty slot.
+		SW = New System.IO.StreamWriter(FileObj.FileName, False, System.Text.Encoding.GetEncoding(932))
+		For Band = 0 To MapWidth \ SELECT_WINDOW_X - 1
+			For Y = 1 To MapHeight
+				For X = 1 To SELECT_WINDOW_X
+					SW.Write(MapData(CurrentLayer, Band * SELECT_WINDOW_X + X, Y, TERRAIN_NUM) & IIf(X < SELECT_WINDOW_X, ",", vbCrLf))
+				Next X
+			Next Y
+		Next Band
+		SW.Close()
+
+		TC.MakeTerrainList()
+	End Sub
+
+	'=========================================================================
 	'       マップ画像の作成
 	'=========================================================================
 	Public Sub SetupBackground(Optional ByVal ID As Short = 0, Optional ByVal x1 As Short = 0, Optional ByVal y1 As Short = 0, Optional ByVal x2 As Short = 0, Optional ByVal y2 As Short = 0)
@@ -1478,23 +1516,23 @@ ErrorHandler:
 						IsLoaded = False
 						If MapBitmapPath <> "" Then
 							If Len(Dir(MapBitmapPath & FileName1)) > 0 Then
-								TmpBitmapField = System.Drawing.Image.FromFile(MapBitmapPath & FileName1)
+								TmpBitmapField = System.Drawing.Image.FromFile(Replace(MapBitmapPath & FileName1, "\", "/"))
 								IsLoaded = True
 							ElseIf Len(Dir(MapBitmapPath & FileName2)) > 0 Then
-								TmpBitmapField = System.Drawing.Image.FromFile(MapBitmapPath & FileName2)
+								TmpBitmapField = System.Drawing.Image.FromFile(Replace(MapBitmapPath & FileName2, "\", "/"))
 								IsLoaded = True
 							ElseIf Len(Dir(MapBitmapPath & FileName3)) > 0 Then
-								TmpBitmapField = System.Drawing.Image.FromFile(MapBitmapPath & FileName3)
+								TmpBitmapField = System.Drawing.Image.FromFile(Replace(MapBitmapPath & FileName3, "\", "/"))
 								IsLoaded = True
 							End If
 						End If
 						If Not IsLoaded Then
 							If Len(Dir(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName1)) > 0 Then
-								TmpBitmapField = System.Drawing.Image.FromFile(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName1)
+								TmpBitmapField = System.Drawing.Image.FromFile(Replace(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName1, "\", "/"))
 							ElseIf Len(Dir(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName2)) > 0 Then
-								TmpBitmapField = System.Drawing.Image.FromFile(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName2)
+								TmpBitmapField = System.Drawing.Image.FromFile(Replace(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName2, "\", "/"))
 							ElseIf Len(Dir(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName3)) > 0 Then
-								TmpBitmapField = System.Drawing.Image.FromFile(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName3)
+								TmpBitmapField = System.Drawing.Image.FromFile(Replace(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName3, "\", "/"))
 							ElseIf frmMain._mnuDisplayItem_4.Checked Then
 								TmpBitmapField = frmMain.netLab.Image
 							Else
@@ -1540,7 +1578,8 @@ ErrorHandler:
 	Public Sub RefreshScreen()
 		If frmMain.HScroll_Renamed.Value <> MapX Then
 			frmMain.HScroll_Renamed.Value = MapX
-		ElseIf frmMain.VScroll_Renamed.Value <> MapY Then
+		End If
+		If frmMain.VScroll_Renamed.Value <> MapY Then
 			frmMain.VScroll_Renamed.Value = MapY
 		End If
 		frmMain.picMain.Refresh()

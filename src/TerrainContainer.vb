@@ -135,11 +135,11 @@ Friend Class TerrainContainer
         'マップビットマッップパスの設定
         MapBitmapPath = MapPath & "\Bitmap\Map\"
         ' If the map folder has no Bitmap\Map, the one under its parent folder is tried. Example:
-        ' MapPath "C:\Game\Maps" gives "C:\Game\Bitmap\Map\". The scan stops on the backslash, so
-        ' Left keeps it.
+        ' MapPath "C:\Game\Maps" gives "C:\Game\Bitmap\Map\". The scan stops on the "\" or "/",
+        ' so Left keeps it.
         If Dir(MapBitmapPath, FileAttribute.Directory) = "" And InStr(MapBitmapPath, "\") > 2 Then
             Dim branch As Short = Len(MapPath)
-            Do While Mid(MapPath, branch, 1) <> "\"
+            Do While Mid(MapPath, branch, 1) Like "[!\/]"
                 branch = branch - 1
             Loop : MapBitmapPath = Left(MapPath, branch) & "Bitmap\Map\"
         End If
@@ -153,7 +153,7 @@ Friend Class TerrainContainer
             ' An empty result here means the parent folder's terrain.txt is tried instead.
             If Dir(MapDataPath, FileAttribute.Normal) = "" Then
                 Dim branch As Short = Len(MapPath)
-                Do While Mid(MapPath, branch, 1) <> "\"
+                Do While Mid(MapPath, branch, 1) Like "[!\/]"
                     branch = branch - 1
                 Loop : MapDataPath = Left(MapPath, branch) & "Data\System\terrain.txt"
                 ' The parent folder may be the application folder itself, and clearing the path
@@ -697,7 +697,7 @@ Friend Class TerrainContainer
                     sflag = True
                 End If
             End If
-            TB_Table.Add(Image.FromFile(select_path))
+            TB_Table.Add(Image.FromFile(Replace(select_path, "\", "/")))
             BitmapIDCounter = BitmapIDCounter + 1
 
             If sflag = False Then Exit For
