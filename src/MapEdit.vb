@@ -1090,7 +1090,7 @@ Module MapEdit
 			MapFileVer = CStr(3)
 		Else
 			IsTopEdited = False
-			MapFileVer = CStr(2)
+			If MapDataVersion > 0 Then MapFileVer = CStr(2)
 		End If
 
 		FileClose(FileNumber)

@@ -89,3 +89,44 @@ Friend Module Scenario
         Return layer.GetPixel(32 * (x - 1) + 16, 32 * (y - 1) + 16).ToArgb()
     End Function
 End Module
+
+Friend Module TestMaps
+    Public Const Terrains As String = "0" & vbCrLf & "赤地, red" & vbCrLf & "陸, 1, 0, 0" & vbCrLf & vbCrLf &
+        "20" & vbCrLf & "青地, blue" & vbCrLf & "陸, 1.5, 10, 20" & vbCrLf & "森Lv1=テスト" & vbCrLf & vbCrLf &
+        "21" & vbCrLf & "隠し, hidden" & vbCrLf & "陸, 1, 0, 0" & vbCrLf & "エディタ非表示" & vbCrLf
+
+    ''' <summary>
+    ''' A map file's text in the 20300 format, from each cell's "type,num" on both layers.
+    ''' </summary>
+    Public Function MapText(w As Integer, h As Integer, cell As Func(Of Integer, Integer, Integer, String)) As String
+        Dim text As New Text.StringBuilder("""MapData""" & vbCrLf & "20300" & vbCrLf & w & "," & h & vbCrLf)
+        For layer As Integer = 0 To 1
+            If layer = 1 Then text.Append("""Layer""" & vbCrLf)
+            For x As Integer = 1 To w
+                For y As Integer = 1 To h
+                    text.Append(cell(layer, x, y) & vbCrLf)
+                Next
+            Next
+        Next
+        Return text.ToString()
+    End Function
+
+    ''' <summary>
+    ''' Opens a scenario's 20×20 map through LoadMapData: terrain 0 red (chip 1 lime), 20 blue
+    ''' (local chip -1 yellow), 21 hidden; base cells 0,0 but (2,3) 20,0; top empty but (1,1) 20,-1.
+    ''' Gives the map file's path, and leaves the base layer chosen.
+    ''' </summary>
+    Public Function OpenScenario(Optional name As String = "test.map") As String
+        Dim folder As String = MakeFolder(Terrains)
+        Dim file As String = IO.Path.Combine(folder, name)
+        MakeChip(folder, "red0000", Color.Red)
+        MakeChip(folder, "red0001", Color.Lime)
+        MakeChip(folder, "blue0000", Color.Blue)
+        MakeChip(folder, "blue-1", Color.Yellow)
+        MakeChip(folder, "hidden0000", Color.Gray)
+        IO.File.WriteAllText(file, MapText(20, 20, Function(layer, x, y) If(layer = 0, If(x = 2 And y = 3, "20,0", "0,0"), If(x = 1 And y = 1, "20,-1", "10000,10000"))))
+        LoadMapData(file)
+        If CurrentLayer = LAYER_TOP Then LayerChange()
+        Return file
+    End Function
+End Module

@@ -24,3 +24,48 @@ Public Class StartTests
         Assert.True(GridConfig And CoodinateConfig And NumberConfig And LayerNetConfig And SelectTypeConfig)
     End Sub
 End Class
+
+Public Class ScenarioStartTests
+    <Fact> Public Sub StartOnAScenarioFolderDrawsItsChipsAndLabels()
+        Dim folder As String = MakeFolder(Terrains)
+        MakeChip(folder, "red0000", Color.Red)
+        MakeChip(folder, "red0001", Color.Lime)
+        MakeChip(folder, "blue0000", Color.Blue)
+        MakeChip(folder, "blue-1", Color.Yellow)
+        MakeChip(folder, "hidden0000", Color.Gray)
+        MapFileName = "無題"
+        MapPath_old = folder
+        TC.MakeTerrainList()
+        SetMapSize(20, 20, MODE_INITIALIZE)
+        SetupBackground(LAYER_BASE)
+        SetupBackground(LAYER_TOP)
+        TC.SelectTerrainType(TDList.Name(MapData(LAYER_BASE, 1, 1, TERRAIN_TYPE)))
+        TC.SelectTerrain(MapData(LAYER_BASE, 1, 1, TERRAIN_TYPE), MapData(LAYER_BASE, 1, 1, TERRAIN_NUM), MODE_INITIALIZE)
+
+        Assert.Equal(Color.Red.ToArgb(), Pixel(MapBitmapField_Base, 20, 20))
+        Assert.Equal(Color.Lime.ToArgb(), Pixel(TerrainBitmapField, 2, 1))
+        Assert.Equal(Color.Red.ToArgb(), CurrentBitmapField.GetPixel(16, 16).ToArgb())
+        Assert.Equal("赤地(1/1) red ｺｽﾄ:1", Window.labChipType.Text & " " & Window.labChipBitmap.Text & " " & Window.labTerrainCost.Text)
+        Dim items As String() = Window.cboTerrainList.Items.Cast(Of String).ToArray()
+        Assert.Contains("青地(ローカル)", items)
+        Assert.DoesNotContain("隠し", items)
+
+        ' Choosing a terrain in the list shows its first page and its data.
+        Window.cboTerrainList.SelectedIndex = Array.IndexOf(items, "青地(ローカル)")
+        Assert.Equal(Color.Yellow.ToArgb(), Pixel(TerrainBitmapField, 1, 1))
+        Assert.Equal("ｺｽﾄ:1.5 回避:10% 防御:20% 森Lv1", Window.labTerrainCost.Text & " " & Window.labTerrainEva.Text & " " & Window.labTerrainDamage.Text & " " & Window.labTerrainAb.Text)
+    End Sub
+
+    <Fact> Public Sub MapFileOpensWithItsChipsOnBothLayers()
+        Dim file As String = OpenScenario()
+
+        Assert.Equal(Color.Red.ToArgb(), Pixel(MapBitmapField_Base, 1, 1))
+        Assert.Equal(Color.Blue.ToArgb(), Pixel(MapBitmapField_Base, 2, 3))
+        Assert.Equal(Color.Yellow.ToArgb(), Pixel(MapBitmapField_Top, 1, 1))
+        Assert.Equal("3", MapFileVer)
+        Assert.True(IsTopEdited)
+        ' Cell (1,1) holds the list's first terrain.
+        Assert.Equal(0, Window.cboTerrainList.SelectedIndex)
+        Assert.StartsWith("ＭapＥditorＬayerＴype test.map (20×20)", Window.Text)
+    End Sub
+End Class
