@@ -1578,8 +1578,7 @@ ErrorHandler:
 	Public Sub RefreshScreen()
 		If frmMain.HScroll_Renamed.Value <> MapX Then
 			frmMain.HScroll_Renamed.Value = MapX
-		End If
-		If frmMain.VScroll_Renamed.Value <> MapY Then
+		ElseIf frmMain.VScroll_Renamed.Value <> MapY Then
 			frmMain.VScroll_Renamed.Value = MapY
 		End If
 		frmMain.picMain.Refresh()

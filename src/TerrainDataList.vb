@@ -1,5 +1,4 @@
 Option Strict Off
-Imports System.IO
 
 ''' <summary>
 ''' The terrains of terrain.txt by terrain number (0 to MAX_TERRAIN_DATA_NUM), as the map cells
@@ -88,7 +87,7 @@ Friend Class TerrainDataList
     ''' with DataErrorMessage, and the rest of the file is not read.
     ''' </summary>
     Public Sub Load(ByVal fname As String)
-        Dim SR As New StreamReader(fname, System.Text.Encoding.GetEncoding(932))
+        Dim SR As New System.IO.StreamReader(fname, System.Text.Encoding.GetEncoding(932))
         Dim line_num As Short = 0
         Dim line_buf As String, err_msg As String = "", namepart As String
         Dim fields() As String
@@ -169,7 +168,7 @@ Friend Class TerrainDataList
     ''' The next line without its comments ("#" lines, text from "//" on), joined with the lines
     ''' after it while it ends with "_". Nothing at the end of the file.
     ''' </summary>
-    Private Function ReadDataLine(ByVal SR As StreamReader, ByRef line_num As Short) As String
+    Private Function ReadDataLine(ByVal SR As System.IO.StreamReader, ByRef line_num As Short) As String
         Dim buf As String
         ReadDataLine = Nothing
         Do Until SR.EndOfStream

@@ -1,7 +1,6 @@
 ' Stand-in for the kernel32 calls that Mono can't load (no Windows DLLs here): a millisecond counter
 ' and the file search over one folder and its wildcard, as Windows does it.
 Option Strict Off
-Imports System.Collections.Generic
 
 Module Kernel32
     Private Searches As New Dictionary(Of Integer, Queue(Of String))

@@ -1,4 +1,3 @@
-Imports System.IO
 
 Public Class EditTests
     Private Sub ChooseChip(terrain As String, chip As Short)

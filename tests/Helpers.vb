@@ -1,5 +1,3 @@
-Imports System.Collections.Generic
-Imports System.IO
 
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 

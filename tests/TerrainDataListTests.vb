@@ -1,4 +1,3 @@
-Imports System.IO
 
 Public Class TerrainDataListTests
     <Fact> Public Sub LoadReadsEntriesCommentsContinuedLinesAndEffects()
