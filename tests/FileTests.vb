@@ -19,13 +19,15 @@ Public Class FileTests
     End Sub
 
     <Fact> Public Sub HeaderlessMapIsTwentyByTwenty()
-        Dim map As String = Path.Combine(Path.GetDirectoryName(OpenScenario()), "old.map")
+        ' The map lies in a folder below the scenario's Data and Bitmap.
+        Dim map As String = Path.Combine(Directory.CreateDirectory(Path.Combine(Path.GetDirectoryName(OpenScenario()), "maps")).FullName, "old.map")
         File.WriteAllText(map, String.Join(vbCrLf, Enumerable.Repeat("1,0", 399)) & vbCrLf & "0,0" & vbCrLf)
         LoadMapData(map)
 
         Assert.Equal("1", MapFileVer)
         Assert.Equal(New Short() {1, 0}, {MapData(LAYER_BASE, 1, 1, TERRAIN_TYPE), MapData(LAYER_BASE, 20, 20, TERRAIN_TYPE)})
         Assert.Equal(NO_FILE, MapData(LAYER_TOP, 20, 20, TERRAIN_NUM))
+        Assert.Equal(Color.Red.ToArgb(), Pixel(MapBitmapField_Base, 20, 20))
     End Sub
 
     <Fact> Public Sub LargerMapKeepsCellsAndFillsFromTheFirst()
