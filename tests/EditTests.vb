@@ -1,9 +1,18 @@
-
 Public Class EditTests
     Private Sub ChooseChip(terrain As String, chip As Short)
         CurrentPage = 0
         TC.SelectTerrainType(terrain)
         TC.SelectTerrain(CurrentTerrain, chip)
+    End Sub
+
+    ''' <summary>
+    ''' Pastes the copied area with its top left at (x, y), as a click on the map does.
+    ''' </summary>
+    Private Sub PasteAt(x As Short, y As Short)
+        AreaPasteStart()
+        SelectedAreaX1 = x : SelectedAreaY1 = y
+        SelectedAreaX2 = x + SelectedAreaW : SelectedAreaY2 = y + SelectedAreaH
+        PasteSelectedArea()
     End Sub
 
     <Fact> Public Sub PaintedCellIsUndone()
@@ -24,10 +33,7 @@ Public Class EditTests
         AreaCopyStart()
         SelectedAreaX1 = 3 : SelectedAreaY1 = 3 : SelectedAreaX2 = 2 : SelectedAreaY2 = 2
         CopySelectedArea()
-        AreaPasteStart()
-        SelectedAreaX1 = 20 : SelectedAreaY1 = 19
-        SelectedAreaX2 = SelectedAreaX1 + SelectedAreaW : SelectedAreaY2 = SelectedAreaY1 + SelectedAreaH
-        PasteSelectedArea()
+        PasteAt(20, 19)
 
         Assert.Equal(20, MapData(LAYER_BASE, 20, 20, TERRAIN_TYPE))
         Assert.Equal(Color.Blue.ToArgb(), Pixel(MapBitmapField_Base, 20, 20))
@@ -41,10 +47,7 @@ Public Class EditTests
         AreaCopyStart()
         SelectedAreaX1 = 1 : SelectedAreaY1 = 1 : SelectedAreaX2 = 3 : SelectedAreaY2 = 1
         CopySelectedChipArea()
-        AreaPasteStart()
-        SelectedAreaX1 = 5 : SelectedAreaY1 = 5
-        SelectedAreaX2 = SelectedAreaX1 + SelectedAreaW : SelectedAreaY2 = SelectedAreaY1 + SelectedAreaH
-        PasteSelectedArea()
+        PasteAt(5, 5)
 
         Assert.Equal(New Short() {0, 1}, {MapData(LAYER_BASE, 6, 5, TERRAIN_TYPE), MapData(LAYER_BASE, 6, 5, TERRAIN_NUM)})
         Assert.Equal(Color.Lime.ToArgb(), Pixel(MapBitmapField_Base, 6, 5))

@@ -1,4 +1,3 @@
-
 Public Class FileTests
     <Fact> Public Sub EachFormatIsReadBack()
         Dim folder As String = Path.GetDirectoryName(OpenScenario())

@@ -1,4 +1,3 @@
-
 Public Class StartTests
     <Fact> Public Sub StartWritesSettingsAndShowsUntitledMap()
         Dim title As String = ""

@@ -1,4 +1,3 @@
-
 Public Class TerrainDataListTests
     <Fact> Public Sub LoadReadsEntriesCommentsContinuedLinesAndEffects()
         Dim list As New TerrainDataList
