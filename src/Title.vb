@@ -4,4 +4,13 @@ Friend Class Title
 		MyBase.New()
 		InitializeComponent()
 	End Sub
+
+	''' <summary>
+	''' Mono paints a window only from its message queue, and Main runs no message loop until the
+	''' end, so the splash handles its pending messages here to be seen at once.
+	''' </summary>
+	Public Overrides Sub Refresh()
+		MyBase.Refresh()
+		System.Windows.Forms.Application.DoEvents()
+	End Sub
 End Class

@@ -5,7 +5,7 @@ Public Class StartTests
         GridConfig = False : CoodinateConfig = False : NumberConfig = False : LayerNetConfig = False : SelectTypeConfig = False
         Using closer As New Timer With {.Interval = 100}
             AddHandler closer.Tick, Sub()
-                                        If IsGUILocked Then Exit Sub
+                                        If IsGUILocked Or Not Window.Visible Then Exit Sub
                                         title = Window.Text
                                         Window.Close()
                                     End Sub
