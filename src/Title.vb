@@ -7,10 +7,10 @@ Friend Class Title
 
 	''' <summary>
 	''' Mono paints a window only from its message queue, and Main runs no message loop until the
-	''' end, so the splash handles its pending messages here to be seen at once.
+	''' end, so the splash, while it is shown, handles its pending messages here to be seen at once.
 	''' </summary>
 	Public Overrides Sub Refresh()
 		MyBase.Refresh()
-		System.Windows.Forms.Application.DoEvents()
+		If Visible Then System.Windows.Forms.Application.DoEvents()
 	End Sub
 End Class
