@@ -109,18 +109,26 @@ Friend Module TestMaps
     End Function
 
     ''' <summary>
-    ''' Opens a scenario's 20×20 map through LoadMapData: terrain 0 red (chip 1 lime), 20 blue
-    ''' (local chip -1 yellow), 21 hidden; base cells 0,0 but (2,3) 20,0; top empty but (1,1) 20,-1.
-    ''' Gives the map file's path, and leaves the base layer chosen.
+    ''' A scenario folder with Terrains and their chips: terrain 0 red (chip 1 lime), 20 blue (local
+    ''' chip -1 yellow), 21 hidden.
     ''' </summary>
-    Public Function OpenScenario(Optional name As String = "test.map") As String
+    Public Function MakeScenario() As String
         Dim folder As String = MakeFolder(Terrains)
-        Dim file As String = IO.Path.Combine(folder, name)
         MakeChip(folder, "red0000", Color.Red)
         MakeChip(folder, "red0001", Color.Lime)
         MakeChip(folder, "blue0000", Color.Blue)
         MakeChip(folder, "blue-1", Color.Yellow)
         MakeChip(folder, "hidden0000", Color.Gray)
+        Return folder
+    End Function
+
+    ''' <summary>
+    ''' Opens a 20×20 map of MakeScenario's through LoadMapData: base cells 0,0 but (2,3) 20,0; top
+    ''' empty but (1,1) 20,-1.
+    ''' Gives the map file's path, and leaves the base layer chosen.
+    ''' </summary>
+    Public Function OpenScenario(Optional name As String = "test.map") As String
+        Dim file As String = IO.Path.Combine(MakeScenario(), name)
         IO.File.WriteAllText(file, MapText(20, 20, Function(layer, x, y) If(layer = 0, If(x = 2 And y = 3, "20,0", "0,0"), If(x = 1 And y = 1, "20,-1", "10000,10000"))))
         LoadMapData(file)
         If CurrentLayer = LAYER_TOP Then LayerChange()

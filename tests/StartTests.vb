@@ -25,14 +25,8 @@ End Class
 
 Public Class ScenarioStartTests
     <Fact> Public Sub StartOnAScenarioFolderDrawsItsChipsAndLabels()
-        Dim folder As String = MakeFolder(Terrains)
-        MakeChip(folder, "red0000", Color.Red)
-        MakeChip(folder, "red0001", Color.Lime)
-        MakeChip(folder, "blue0000", Color.Blue)
-        MakeChip(folder, "blue-1", Color.Yellow)
-        MakeChip(folder, "hidden0000", Color.Gray)
         MapFileName = "無題"
-        MapPath_old = folder
+        MapPath_old = MakeScenario()
         TC.MakeTerrainList()
         SetMapSize(20, 20, MODE_INITIALIZE)
         SetupBackground(LAYER_BASE)
