@@ -399,9 +399,9 @@ Module MapEdit
 		'タイトルをセット
 		MapFileName = "無題"
 		TC.MakeTerrainList()
-		MainTitleChange()
 
 		SetMapSize(20, 20, MODE_INITIALIZE)
+		MainTitleChange()
 		For X = 1 To MapWidth
 			For Y = 1 To MapHeight
 				MapData(LAYER_BASE, X, Y, TERRAIN_TYPE) = 0
@@ -519,8 +519,8 @@ Module MapEdit
 				End Select
 			End If
 
-			SaveMapData(FileObj.FileName, FileObj.FilterIndex)
 			MapFileVer = CStr(FileObj.FilterIndex)
+			SaveMapData(FileObj.FileName, FileObj.FilterIndex)
 
 			'地形画像選択の情報を更新
 			TC.MakeTerrainList()

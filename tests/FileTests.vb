@@ -60,6 +60,18 @@ Public Class FileTests
         End Using
         Assert.Equal(other, MapFileName)
         Assert.DoesNotContain("""Layer""", File.ReadAllText(other))
+
+        ' An untitled map takes the format chosen in the warning before its title is set.
+        ' Main names the formats; a test may run before it.
+        TITLE_VER_STR(MAP_TYPE_VER2) = "2.2" : TITLE_VER_STR(MAP_TYPE_VER3) = "layer"
+        Dim untitled As String = Path.Combine(Path.GetDirectoryName(map), "untitled.map")
+        MapFileName = "無題"
+        MapFileVer = CStr(MAP_TYPE_VER2)
+        IsChanged = True : IsTopEdited = True
+        Using answers As New DialogAnswers(untitled, "Yes", "OK")
+            Assert.True(OverFileSave())
+        End Using
+        Assert.EndsWith("untitled.map (20×20) layer", Window.Text)
     End Sub
 
     <Fact> Public Sub LayerDrawEventFileHasTopChips()
@@ -108,6 +120,7 @@ Public Class FileTests
 
     <Fact> Public Sub NewMapAndCloseAskToSaveFirst()
         Dim map As String = OpenScenario()
+        SetMapSize(6, 8)
         IsChanged = True
         Using answers As New DialogAnswers("Cancel", "No")
             NewFileEdit()
@@ -115,6 +128,7 @@ Public Class FileTests
             NewFileEdit()
         End Using
         Assert.Equal("無題", MapFileName)
+        Assert.Contains("無題 (20×20)", Window.Text)
         Assert.Equal(0, MapData(LAYER_BASE, 2, 3, TERRAIN_TYPE))
 
         Dim form As frmMain = Window
