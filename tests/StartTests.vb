@@ -25,14 +25,10 @@ End Class
 
 Public Class ScenarioStartTests
     <Fact> Public Sub StartOnAScenarioFolderDrawsItsChipsAndLabels()
-        MapFileName = "無題"
+        ' An untitled map takes the folder of the last map opened or saved.
+        IsChanged = False
         MapPath_old = MakeScenario()
-        TC.MakeTerrainList()
-        SetMapSize(20, 20, MODE_INITIALIZE)
-        SetupBackground(LAYER_BASE)
-        SetupBackground(LAYER_TOP)
-        TC.SelectTerrainType(TDList.Name(MapData(LAYER_BASE, 1, 1, TERRAIN_TYPE)))
-        TC.SelectTerrain(MapData(LAYER_BASE, 1, 1, TERRAIN_TYPE), MapData(LAYER_BASE, 1, 1, TERRAIN_NUM), MODE_INITIALIZE)
+        NewFileEdit()
 
         Assert.Equal(Color.Red.ToArgb(), Pixel(MapBitmapField_Base, 20, 20))
         Assert.Equal(Color.Lime.ToArgb(), Pixel(TerrainBitmapField, 2, 1))
