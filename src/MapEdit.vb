@@ -466,8 +466,8 @@ Module MapEdit
 
 
 		' True means the caller may go on: nothing changed, the user chose not to save, or the
-		' save finished. False means the user cancelled. With Chk 0 the map is saved without
-		' asking.
+		' save finished. False means the user cancelled or the save failed. With Chk 0 the map is
+		' saved without asking.
 		OverFileSave = False
 		If IsChanged = False Then
 			OverFileSave = True
@@ -543,7 +543,8 @@ Module MapEdit
 			SaveMapData(MapFileName, MapFileVer)
 		End If
 
-		OverFileSave = True
+		' SaveMapData clears IsChanged only when the whole file was written.
+		OverFileSave = Not IsChanged
 
 	End Function
 
@@ -664,6 +665,7 @@ Module MapEdit
 		' Only the MapWindowWidth×MapWindowHeight area in use is copied.
 		tmpGraphics0.DrawImage(MapBitmapField_Base, ClearRect, ClearRect, System.Drawing.GraphicsUnit.Pixel)
 		tmpGraphics1.DrawImage(MapBitmapField_Top, ClearRect, ClearRect, System.Drawing.GraphicsUnit.Pixel)
+		tmpGraphics0.Dispose() : tmpGraphics1.Dispose()
 
 		If Change Then
 			IsChanged = True
@@ -1458,10 +1460,12 @@ ErrorHandler:
 			TargetBitmap = MapBitmapField_Top
 		End If
 
-		' Only a call starting at column 0 clears the bitmap. A partial redraw keeps the pixels
-		' outside its rectangle.
+		' Only a call starting at column 0 clears the bitmap. A partial redraw clears its own
+		' rectangle, so that a cell left empty loses its old chip, and keeps the pixels outside it.
 		If x1 = 0 Then
 			G.Clear(System.Drawing.Color.White)
+		Else
+			G.FillRectangle(System.Drawing.Brushes.White, 32 * (x1 - 1), 32 * (y1 - 1), 32 * (x2 - x1 + 1), 32 * (y2 - y1 + 1))
 		End If
 		If x1 <= 0 Then
 			x1 = 1
@@ -1546,6 +1550,8 @@ ErrorHandler:
 						NumCache.Add(MapData(ID, X, Y, TERRAIN_NUM))
 						ImageCache.Add(TmpBitmapField.Clone())
 						CacheCount = CacheCount + 1
+						' An image loaded from a file is released once cloned; the blank chips stay.
+						If TmpBitmapField IsNot frmMain.netLab.Image And TmpBitmapField IsNot frmMain.whiteLab.Image Then TmpBitmapField.Dispose()
 					Else
 						DrawRect.X = 32 * (X - 1)
 						DrawRect.Y = 32 * (Y - 1)
@@ -1566,7 +1572,11 @@ ErrorHandler:
 			MapY = 1
 		End If
 
+		For i = 0 To CacheCount - 1
+			ImageCache(i).Dispose()
+		Next i
 		ImageCache.Clear()
+		G.Dispose() : GuideGraphics.Dispose()
 		RefreshScreen()
 	End Sub
 
@@ -1754,6 +1764,7 @@ ErrorHandler:
 
 		' The cell is drawn from the selected chip preview instead of reloading the file.
 		G.DrawImage(CurrentBitmapField, DrawRect, 0, 0, 32, 32, System.Drawing.GraphicsUnit.Pixel)
+		G.Dispose() : CurrentG.Dispose()
 
 		frmMain.picMain.Refresh()
 		frmMain.picGlobalMap.Refresh()

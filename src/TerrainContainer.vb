@@ -388,32 +388,33 @@ Friend Class TerrainContainer
                         ' built, so TC_List(1) gets the same layout as TC_List(0).
                         If Len(SelectFile) > 0 Then
                             SubChipFileList.Clear()
-                            Dim stream_reader As New StreamReader(SelectConfig, System.Text.Encoding.GetEncoding("Shift-JIS"))
-                            Do
-                                buf = stream_reader.ReadLine()
-                                ' A line containing "#" anywhere is skipped whole, as is a line of
-                                ' 10 characters or fewer. Each kept line must hold six
-                                ' comma-separated whole numbers within Short range, and the sixth
-                                ' is the remainder after the fifth comma. Example: "1,2,3,4,5,6"
-                                ' is 11 characters and is read.
-                                If InStr(buf, "#") = 0 And Len(buf) > 10 Then
-                                    SubChipFileList.Add(CShort(Mid(buf, 1, InStr(buf, ",") - 1)))
-                                    tmpString = buf
-                                    For loop_element = 1 To 5
-                                        tmpString = Mid(tmpString, InStr(tmpString, ",") + 1, Len(tmpString) - InStr(tmpString, ","))
-                                        If loop_element < LOAD_LINE_MAX + 1 Then
-                                            SubChipFileList.Add(CShort(Mid(tmpString, 1, InStr(tmpString, ",") - 1)))
-                                        Else : SubChipFileList.Add(CShort(tmpString))
-                                        End If
-                                    Next loop_element
-                                End If
-                            Loop Until stream_reader.EndOfStream
-                            stream_reader.Close()
+                            Using stream_reader As New StreamReader(SelectConfig, System.Text.Encoding.GetEncoding("Shift-JIS"))
+                                Do
+                                    buf = stream_reader.ReadLine()
+                                    ' A line containing "#" anywhere is skipped whole, as is a line
+                                    ' of 10 characters or fewer. Each kept line must hold six
+                                    ' comma-separated whole numbers within Short range, and the
+                                    ' sixth is the remainder after the fifth comma. Example:
+                                    ' "1,2,3,4,5,6" is 11 characters and is read.
+                                    If InStr(buf, "#") = 0 And Len(buf) > 10 Then
+                                        SubChipFileList.Add(CShort(Mid(buf, 1, InStr(buf, ",") - 1)))
+                                        tmpString = buf
+                                        For loop_element = 1 To 5
+                                            tmpString = Mid(tmpString, InStr(tmpString, ",") + 1, Len(tmpString) - InStr(tmpString, ","))
+                                            If loop_element < LOAD_LINE_MAX + 1 Then
+                                                SubChipFileList.Add(CShort(Mid(tmpString, 1, InStr(tmpString, ",") - 1)))
+                                            Else : SubChipFileList.Add(CShort(tmpString))
+                                            End If
+                                        Next loop_element
+                                    End If
+                                Loop Until stream_reader.EndOfStream
+                            End Using
 
                             ' Config pages are filled row-major, six cells per row, so each kept
                             ' line becomes one grid row and eight lines make a page. A file with
                             ' no kept lines gives max_block 0, because (0 - 1) \ 48 truncates to
-                            ' 0, and that page is all empty cells.
+                            ' 0, and that page is all empty cells. A number with no chip file for
+                            ' this entry is an empty cell too.
                             max_block = (SubChipFileList.Count - 1) \ 48
                             tmp_select_list.Max = max_block
                             ReDim tmp_select_list.Number(max_block, 5, 7)
@@ -421,7 +422,7 @@ Friend Class TerrainContainer
                             For i = 0 To max_block
                                 x = 0 : y = 0
                                 For j = 0 To 47
-                                    If page_max < SubChipFileList.Count Then
+                                    If page_max < SubChipFileList.Count AndAlso loadTD(TID).Contains(SubChipFileList.Item(page_max)) Then
                                         tmp_select_list.Number(i, x, y) = SubChipFileList.Item(page_max)
                                     Else : tmp_select_list.Number(i, x, y) = 10000
                                     End If
@@ -482,13 +483,12 @@ Friend Class TerrainContainer
             ' cFileName is a fixed buffer ending in a null character, and everything from that
             ' character on is dropped.
             FileName = Mid(FileName, 1, InStr(FileName, Chr(0)) - 1)
+            ' The chip number is the text between the bitmap name and ".bmp". Example: for
+            ' bitmap "plain", "plain0012.bmp" gives 12 and "plain-3.bmp" gives -3, while
+            ' "plain0012_old.bmp" holds no number and is passed over. This pass only counts, and it
+            ' must accept the same files as SearchMapChip so MaxTerrain matches the entries made.
             'ファイル名称にマルチバイトが含まれている場合の回避
-            If LCase(FileName) Like LCase(TDList.Bitmap(order_id)) & "[-0-9]*.bmp" Then
-                ' The chip number is the text between the bitmap name and ".bmp". Example: for
-                ' bitmap "plain", "plain0012.bmp" gives 12 and "plain-3.bmp" gives -3. This pass
-                ' only counts, and it must accept the same files as SearchMapChip so MaxTerrain
-                ' matches the entries made.
-                selectNum = CShort(Mid(FileName, Len(TDList.Bitmap(order_id)) + 1, Len(FileName) - Len(TDList.Bitmap(order_id)) - 4))
+            If LCase(FileName) Like LCase(TDList.Bitmap(order_id)) & "[-0-9]*.bmp" AndAlso Short.TryParse(Mid(FileName, Len(TDList.Bitmap(order_id)) + 1, Len(FileName) - Len(TDList.Bitmap(order_id)) - 4), selectNum) Then
                 If selectNum >= 0 Then
                     BmpFileCnt(0) += 1
                 Else : BmpFileCnt(1) += 1
@@ -522,8 +522,7 @@ Friend Class TerrainContainer
             FileName = New String(MapChip.cFileName)
             FileName = Mid(FileName, 1, InStr(FileName, Chr(0)) - 1)
             'ファイル名称にマルチバイトが含まれている場合の回避
-            If LCase(FileName) Like LCase(TDList.Bitmap(order_id)) & "[-0-9]*.bmp" Then
-                zz = CShort(Mid(FileName, Len(TDList.Bitmap(order_id)) + 1, Len(FileName) - Len(TDList.Bitmap(order_id)) - 4))
+            If LCase(FileName) Like LCase(TDList.Bitmap(order_id)) & "[-0-9]*.bmp" AndAlso Short.TryParse(Mid(FileName, Len(TDList.Bitmap(order_id)) + 1, Len(FileName) - Len(TDList.Bitmap(order_id)) - 4), zz) Then
                 If zz < 0 Then
                     BmpFileList(1).Add(CObj(zz))
                     BmpFileCnt(1) += 1
@@ -598,6 +597,7 @@ Friend Class TerrainContainer
         frmMain.labTerrainType.Refresh() : frmMain.labTerrainCost.Refresh() : frmMain.labTerrainEva.Refresh()
         frmMain.labTerrainDamage.Refresh()
         CurrentTerrain = Cterrain
+        cgraphicsTarget.Dispose()
     End Sub
 
     Sub SelectTerrain(ByVal ID As Short, ByVal sub_id As Short, Optional ByVal opt As Short = 0)
@@ -636,6 +636,7 @@ Friend Class TerrainContainer
         cgraphicsTarget.DrawImage(TB_Table.Item(RegistAList(LTid) + SubID), graphicsRect, 0, 0, 32, 32, GraphicsUnit.Pixel)
         frmMain.picCurrent.Refresh()
         frmMain.picTerrainBitmap.Refresh()
+        cgraphicsTarget.Dispose() : cgraphics.Dispose()
     End Sub
 
     Public Sub RegisterBitmap(ByVal ID As Short)
@@ -697,10 +698,10 @@ Friend Class TerrainContainer
                     sflag = True
                 End If
             End If
-            TB_Table.Add(Image.FromFile(Replace(select_path, "\", "/")))
+            ' A chip under none of the three names gets the blank chip, so that the entry's later
+            ' chips keep their offsets in TB_Table.
+            TB_Table.Add(If(sflag, Image.FromFile(Replace(select_path, "\", "/")), frmMain.whiteLab.Image))
             BitmapIDCounter = BitmapIDCounter + 1
-
-            If sflag = False Then Exit For
         Next loop_cnt
 
         Loading.Visible = False

@@ -99,6 +99,23 @@ Public Class EditTests
         Assert.Equal("青地(1/2)", Window.labChipType.Text)
     End Sub
 
+    <Fact> Public Sub ChipFilesOutsideTheLoadedNamesKeepTheChipWindowInOrder()
+        Dim folder As String = Path.GetDirectoryName(OpenScenario())
+        ' Chip 5 lies under none of the three names that the chips load from; chip 9 comes after
+        ' it. "red0001_old" holds no chip number.
+        Directory.CreateDirectory(Path.Combine(folder, "Bitmap/Map/red"))
+        MakeChip(folder, "red/red5", Color.Gray)
+        MakeChip(folder, "red0009", Color.Blue)
+        MakeChip(folder, "red0001_old", Color.Gray)
+        TC.MakeTerrainList()
+        ChooseChip("赤地", 9)
+
+        Assert.Equal("赤地(1/1)", Window.labChipType.Text)
+        Assert.Equal(Color.White.ToArgb(), Pixel(TerrainBitmapField, 3, 1))
+        Assert.Equal(Color.Blue.ToArgb(), Pixel(TerrainBitmapField, 1, 2))
+        Assert.Equal(Color.Blue.ToArgb(), CurrentBitmapField.GetPixel(16, 16).ToArgb())
+    End Sub
+
     <Fact> Public Sub DisplaySwitchIsSaved()
         NewMap()
         GridConfig = True

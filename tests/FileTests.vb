@@ -122,10 +122,15 @@ Public Class FileTests
         Dim map As String = OpenScenario()
         SetMapSize(6, 8)
         IsChanged = True
-        Using answers As New DialogAnswers("Cancel", "No")
+        Using answers As New DialogAnswers("Cancel", "Yes", "OK", "No")
+            NewFileEdit()
+            Assert.Equal(map, MapFileName)
+            ' A save that fails, here for want of the map's folder, keeps the map.
+            Directory.Delete(Path.GetDirectoryName(map), True)
             NewFileEdit()
             Assert.Equal(map, MapFileName)
             NewFileEdit()
+            Assert.Equal(0, answers.Left)
         End Using
         Assert.Equal("無題", MapFileName)
         Assert.Contains("無題 (20×20)", Window.Text)
