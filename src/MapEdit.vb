@@ -158,7 +158,7 @@ Module MapEdit
 	'リフレッシュブロック
 	Public RefreshBlock As Boolean = False
 
-	Public MapFileVer As String = CStr(3)
+	Public MapFileVer As String = CStr(MAP_TYPE_VER3)
 
 	Public MapPath As String = "" 'map保存用フォルダ
 	Public MapPath_old As String = "" 'map保存用フォルダ（古い）
@@ -187,8 +187,8 @@ Module MapEdit
 	Public TmpBitmapField As New System.Drawing.Bitmap(32, 32)
 
 	'メインウィンドウとグローバルマップのための画像
-	Public MainBitmapField_Base As New System.Drawing.Bitmap(480, 480)
-	Public MainBitmapField_Top As New System.Drawing.Bitmap(480, 480)
+	Public MainBitmapField_Base As New System.Drawing.Bitmap(MainWindowWidth, MainWindowHeight)
+	Public MainBitmapField_Top As New System.Drawing.Bitmap(MainWindowWidth, MainWindowHeight)
 
 	'セーブ用画像
 	Public SaveBitmapField_Base As New System.Drawing.Bitmap(1600, 1600)
@@ -919,7 +919,7 @@ Module MapEdit
 		SetupBackground(LAYER_BASE)
 		SetupBackground(LAYER_TOP)
 
-		If InStr(MapFileName, "SelectConfig") >= 1 And MapWidth Mod 6 = 0 And MapHeight Mod 8 = 0 Then
+		If InStr(MapFileName, "SelectConfig") >= 1 And MapWidth Mod SELECT_WINDOW_X = 0 And MapHeight Mod SELECT_WINDOW_Y = 0 Then
 			ConfigEditConfig = True
 			frmMain.buttun_SelectConfig.Visible = True
 		Else
@@ -1038,7 +1038,7 @@ Module MapEdit
 			MapDataVersion = 0
 			FileClose(FileNumber)
 			FileOpen(FileNumber, fname, OpenMode.Input)
-			MapFileVer = CStr(1)
+			MapFileVer = CStr(MAP_TYPE_VER1)
 		Else
 			Input(FileNumber, buf)
 			' Format 1 stores "Reserved" where later formats store a version number.
@@ -1046,7 +1046,7 @@ Module MapEdit
 				MapDataVersion = CInt(buf)
 			Else
 				MapDataVersion = 0
-				MapFileVer = CStr(1)
+				MapFileVer = CStr(MAP_TYPE_VER1)
 			End If
 			' The "W,H" line is read as two separate Input fields.
 			Input(FileNumber, X)
@@ -1089,10 +1089,10 @@ Module MapEdit
 					End If
 				Next Y
 			Next X
-			MapFileVer = CStr(3)
+			MapFileVer = CStr(MAP_TYPE_VER3)
 		Else
 			IsTopEdited = False
-			If MapDataVersion > 0 Then MapFileVer = CStr(2)
+			If MapDataVersion > 0 Then MapFileVer = CStr(MAP_TYPE_VER2)
 		End If
 
 		FileClose(FileNumber)
@@ -1146,7 +1146,7 @@ ErrorHandler:
 	'=========================================================================
 	'       MAPファイルのセーブ
 	'=========================================================================
-	Public Sub SaveMapData(ByRef fname As String, Optional ByRef MapVer As Short = 3)
+	Public Sub SaveMapData(ByRef fname As String, Optional ByRef MapVer As Short = MAP_TYPE_VER3)
 		Dim X As Short
 		Dim LayerUsed As Boolean
 		Dim Y As Short
@@ -1811,7 +1811,7 @@ ErrorHandler:
 
 		' The selection config button appears only for files with "SelectConfig" in the name whose
 		' size is a multiple of 6×8. That is the chip grid of the 192×256 terrain window.
-		If InStr(MapFileName, "SelectConfig") >= 1 And MapWidth Mod 6 = 0 And MapHeight Mod 8 = 0 Then
+		If InStr(MapFileName, "SelectConfig") >= 1 And MapWidth Mod SELECT_WINDOW_X = 0 And MapHeight Mod SELECT_WINDOW_Y = 0 Then
 			ConfigEditConfig = True
 			frmMain.buttun_SelectConfig.Visible = True
 		Else
@@ -1872,7 +1872,7 @@ ErrorHandler:
 		Dim nFileSizeLow As Integer
 		Dim dwReserved0 As Integer
 		Dim dwReserved1 As Integer
-		<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=257), VBFixedString(256)> Dim cFileName() As Char '#MAX_PATH = 256
+		<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=MAX_PATH + 1), VBFixedString(MAX_PATH)> Dim cFileName() As Char
 		<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.ByValArray, SizeConst:=15), VBFixedString(14)> Dim cAlternate() As Char
 	End Structure
 End Module

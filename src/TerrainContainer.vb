@@ -11,7 +11,7 @@ Imports Microsoft.VisualBasic.Compatibility
 Friend Class TerrainContainer
     ''' <summary>
     ''' Number(page, x, y) holds chip numbers for a 6 by 8 grid of 48 cells per page, and empty
-    ''' cells hold 10000. Max is the last page index, not the page count.
+    ''' cells hold NO_FILE. Max is the last page index, not the page count.
     ''' </summary>
     Structure TerrainSelectList
         Dim Number(,,) As Short
@@ -350,15 +350,15 @@ Friend Class TerrainContainer
                         TerrainNumAList.Add(loadTD(TID))
 
                         '0の地形ページは登録した
-                        max_block = (loadTD(TID).Count - 1) \ 48
+                        max_block = (loadTD(TID).Count - 1) \ TER_SLCT_SIZE
                         tmp_select_list.Max = max_block
                         ' ReDim allocates a new array, so pages already added to TC_List keep
                         ' their own.
-                        ReDim tmp_select_list.Number(max_block, 5, 7)
+                        ReDim tmp_select_list.Number(max_block, SELECT_WINDOW_X - 1, SELECT_WINDOW_Y - 1)
                         page_max = 0
                         For i = 0 To max_block
                             x = 0 : y = 0
-                            For j = 0 To 47
+                            For j = 0 To TER_SLCT_SIZE - 1
                                 ' The first 24 chips of a page fill the left three columns row by
                                 ' row, and the next 24 fill the right three. After chip 23, y
                                 ' reaches 8 and is reset to column 3, row 0.
@@ -369,7 +369,7 @@ Friend Class TerrainContainer
                                 If y = 8 Then x = 3 : y = 0
                                 If page_max < loadTD(TID).Count Then
                                     tmp_select_list.Number(i, x, y) = loadTD(TID).Item(page_max)
-                                Else : tmp_select_list.Number(i, x, y) = 10000
+                                Else : tmp_select_list.Number(i, x, y) = NO_FILE
                                 End If
                                 page_max = page_max + 1 : x = x + 1
                             Next j
@@ -415,19 +415,19 @@ Friend Class TerrainContainer
                             ' no kept lines gives max_block 0, because (0 - 1) \ 48 truncates to
                             ' 0, and that page is all empty cells. A number with no chip file for
                             ' this entry is an empty cell too.
-                            max_block = (SubChipFileList.Count - 1) \ 48
+                            max_block = (SubChipFileList.Count - 1) \ TER_SLCT_SIZE
                             tmp_select_list.Max = max_block
-                            ReDim tmp_select_list.Number(max_block, 5, 7)
+                            ReDim tmp_select_list.Number(max_block, SELECT_WINDOW_X - 1, SELECT_WINDOW_Y - 1)
                             page_max = 0
                             For i = 0 To max_block
                                 x = 0 : y = 0
-                                For j = 0 To 47
+                                For j = 0 To TER_SLCT_SIZE - 1
                                     If page_max < SubChipFileList.Count AndAlso loadTD(TID).Contains(SubChipFileList.Item(page_max)) Then
                                         tmp_select_list.Number(i, x, y) = SubChipFileList.Item(page_max)
-                                    Else : tmp_select_list.Number(i, x, y) = 10000
+                                    Else : tmp_select_list.Number(i, x, y) = NO_FILE
                                     End If
                                     page_max = page_max + 1 : x = x + 1
-                                    If x = 6 Then y = y + 1 : x = 0
+                                    If x = SELECT_WINDOW_X Then y = y + 1 : x = 0
                                 Next j
                             Next i
                         End If
@@ -473,8 +473,7 @@ Friend Class TerrainContainer
 
         condition = file_path & "\" & TDList.Bitmap(order_id) & "*.bmp"
         SearchHandle = FindFirstFile(condition, MapChip)
-        ' FindFirstFile returns INVALID_HANDLE_VALUE (-1) when nothing matches.
-        If SearchHandle = -1 Then
+        If SearchHandle = INVALID_HANDLE_VALUE Then
             Exit Sub
         End If
 
@@ -514,7 +513,7 @@ Friend Class TerrainContainer
 
         condition = file_path & "\" & TDList.Bitmap(order_id) & "*.bmp"
         SearchHandle = FindFirstFile(condition, MapChip)
-        If SearchHandle = -1 Then
+        If SearchHandle = INVALID_HANDLE_VALUE Then
             Exit Sub
         End If
 
@@ -573,12 +572,12 @@ Friend Class TerrainContainer
         Item_No = 0
         If RegistAList(Cterrain) < 0 Then RegisterBitmap(Cterrain)
         cgraphicsTarget.Clear(SystemColors.Control)
-        For zno = 0 To 47
+        For zno = 0 To TER_SLCT_SIZE - 1
             ' Cells are drawn row-major at 32 pixels each, so zno 13 is cell (1, 2) at pixel (32,
-            ' 64). Cells holding 10000 stay in the control color.
-            cx = zno Mod 6 : cy = zno \ 6
+            ' 64). Cells holding NO_FILE stay in the control color.
+            cx = zno Mod SELECT_WINDOW_X : cy = zno \ SELECT_WINDOW_X
             Item_No = CmpT.Number(CurrentPage, cx, cy)
-            If Item_No <> 10000 Then
+            If Item_No <> NO_FILE Then
                 graphicsRect.X = cx * 32 : graphicsRect.Y = cy * 32
                 cgraphicsTarget.DrawImage(GetTerrainBitmap(Cterrain, Item_No), graphicsRect, 0, 0, 32, 32, GraphicsUnit.Pixel)
             End If

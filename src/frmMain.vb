@@ -66,7 +66,7 @@ Friend Class frmMain
 		G.DrawRectangle(System.Drawing.Pens.Red, 128 * (MapX - 1) \ MapWidth, 128 * (MapY - 1) \ MapHeight, 128 * 15 \ MapWidth, 128 * 15 \ MapHeight)
 	End Sub
 
-	'地形選択ウィンドウ：チップ、グリッド、チップ番号（10000は空き）
+	'地形選択ウィンドウ：チップ、グリッド、チップ番号（NO_FILEは空き）
 	Private Sub picTerrainBitmap_Paint(ByVal eventSender As System.Object, ByVal eventArgs As System.Windows.Forms.PaintEventArgs) Handles picTerrainBitmap.Paint
 		Dim G As System.Drawing.Graphics = eventArgs.Graphics
 		Dim X As Short, Y As Short
