@@ -218,22 +218,15 @@ Module MapEdit
 	Public TITLE_EDIT_STR(1) As String
 
 	Public Sub Main()
-		Dim st1 As String, fname As String
-		Dim st2 As String
-		Dim st3 As String, st4 As String
-		Dim st5 As String
+		Dim st1 As String
 		Static TitleStartTime As Integer
 		Static WaitSecond As Integer
-		Dim TitleSP As System.Drawing.Point
-		Dim SW As System.IO.StreamWriter = Nothing
 
 		'起動時刻を記録
 		TitleStartTime = GetTickCount()
 
 		Title.Show()
 		Title.Refresh()
-		TitleSP.X = 194
-		TitleSP.Y = 172
 		TITLE_VER_STR(1) = "SRC2.0以前形式"
 		TITLE_VER_STR(2) = "SRC2.2系列形式"
 		TITLE_VER_STR(3) = "レイヤ情報付き形式"
@@ -1423,10 +1416,8 @@ ErrorHandler:
 	Public Sub SetupBackground(Optional ByVal ID As Short = 0, Optional ByVal x1 As Short = 0, Optional ByVal y1 As Short = 0, Optional ByVal x2 As Short = 0, Optional ByVal y2 As Short = 0)
 		Dim ImageCache As ArrayList
 		Dim FileName1 As String, FileName2 As String, FileName3 As String
-		Dim GuideGraphics As System.Drawing.Graphics
 		Dim IsLoaded As Boolean
 		Dim i As Short
-		Dim TargetBitmap As System.Drawing.Bitmap
 		Dim G As System.Drawing.Graphics
 		Dim DrawRect As System.Drawing.Rectangle
 		Dim LineCount As Short, BarWidth As Short
@@ -1437,13 +1428,11 @@ ErrorHandler:
 
 		NumCache = New ArrayList
 		ImageCache = New ArrayList
-		GuideGraphics = frmMain.guideLab.CreateGraphics()
 		BarWidth = 208
 		LineCount = 0
 		Loading.X = 140
 		Loading.Size = 1
 		G = Nothing
-		TargetBitmap = Nothing
 
 		DrawRect = New System.Drawing.Rectangle
 		DrawRect.X = 0
@@ -1454,10 +1443,8 @@ ErrorHandler:
 		' Any ID other than LAYER_BASE draws the top layer.
 		If ID = LAYER_BASE Then
 			G = System.Drawing.Graphics.FromImage(MapBitmapField_Base)
-			TargetBitmap = MapBitmapField_Base
 		Else
 			G = System.Drawing.Graphics.FromImage(MapBitmapField_Top)
-			TargetBitmap = MapBitmapField_Top
 		End If
 
 		' Only a call starting at column 0 clears the bitmap. A partial redraw clears its own
@@ -1576,7 +1563,7 @@ ErrorHandler:
 			ImageCache(i).Dispose()
 		Next i
 		ImageCache.Clear()
-		G.Dispose() : GuideGraphics.Dispose()
+		G.Dispose()
 		RefreshScreen()
 	End Sub
 
@@ -1740,7 +1727,6 @@ ErrorHandler:
 	'指定された座標の地形を変更
 	Public Sub ChangeTerrain(ByVal X As Short, ByVal Y As Short)
 		Dim G As System.Drawing.Graphics
-		Dim CurrentG As System.Drawing.Graphics = System.Drawing.Graphics.FromImage(CurrentBitmapField)
 		Dim DrawRect As System.Drawing.Rectangle
 
 		DrawRect = New System.Drawing.Rectangle
@@ -1764,7 +1750,7 @@ ErrorHandler:
 
 		' The cell is drawn from the selected chip preview instead of reloading the file.
 		G.DrawImage(CurrentBitmapField, DrawRect, 0, 0, 32, 32, System.Drawing.GraphicsUnit.Pixel)
-		G.Dispose() : CurrentG.Dispose()
+		G.Dispose()
 
 		frmMain.picMain.Refresh()
 		frmMain.picGlobalMap.Refresh()

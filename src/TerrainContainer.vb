@@ -62,7 +62,6 @@ Friend Class TerrainContainer
 
     Public Function GetTerrainChipNumber(ByVal x As Short, ByVal y As Short) As Short
         Dim config_no As Short = 0
-        Dim def_page As Short = 0
         ' With menu item 7 checked, the SelectConfig.txt pages are used instead of the file-number
         ' pages.
         If frmMain._mnuDisplayItem_7.Checked = True Then config_no = 1
@@ -93,15 +92,13 @@ Friend Class TerrainContainer
         Dim SecID, TID As Short
         Dim ChipFileList As New ArrayList
         Dim SubChipFileList As New ArrayList
-        Dim SelectFile As String = "", SelectConfig As String = "", line_buf As String = ""
+        Dim SelectFile As String = "", SelectConfig As String = ""
         Const LOAD_LINE_MAX As Short = 4
         Dim buf As String, loop_element As Short
-        Dim graphicsTarget As Graphics
         Dim tmpString As String
         Dim tmp_select_list As TerrainContainer.TerrainSelectList
         Dim TerrainID As Short
         Dim SelectNum As Short
-        graphicsTarget = frmMain.guideLab.CreateGraphics
 
         SecID = 0
         TID = 0
@@ -110,11 +107,9 @@ Friend Class TerrainContainer
         Const LC As Short = 240
         Dim Lcnt As Short = 0
         Const xx As Short = 108
-        Dim graphicsRect As New Rectangle
         Dim i As Short
         Dim max_block As Short, page_max As Short, x, y As Short
         Dim files As Short
-        Dim Cfile As Boolean
         With Loading
             .X = xx : .Size = 1
         End With
@@ -305,7 +300,6 @@ Friend Class TerrainContainer
                                         If loadTD(TID).Item(loadTD(TID).Count - 1) < SelectNum Then
                                             loadTD(TID).Add(SelectNum)
                                         Else
-                                            Cfile = False
                                             If SelectNum > loadTD(TID).Item(SecID) Then
                                                 For j = SecID + 1 To loadTD(TID).Count - 1
                                                     If SelectNum < loadTD(TID).Item(j) Then
@@ -326,7 +320,6 @@ Friend Class TerrainContainer
                                         If loadTD(TID).Item(loadTD(TID).Count - 1) > SelectNum Then
                                             loadTD(TID).Add(SelectNum)
                                         Else
-                                            Cfile = False
                                             If SelectNum < loadTD(TID).Item(SecID) Then
                                                 For j = SecID + 1 To loadTD(TID).Count - 1
                                                     If SelectNum > loadTD(TID).Item(j) Then
@@ -523,10 +516,10 @@ Friend Class TerrainContainer
             'ファイル名称にマルチバイトが含まれている場合の回避
             If LCase(FileName) Like LCase(TDList.Bitmap(order_id)) & "[-0-9]*.bmp" AndAlso Short.TryParse(Mid(FileName, Len(TDList.Bitmap(order_id)) + 1, Len(FileName) - Len(TDList.Bitmap(order_id)) - 4), zz) Then
                 If zz < 0 Then
-                    BmpFileList(1).Add(CObj(zz))
+                    BmpFileList(1).Add(zz)
                     BmpFileCnt(1) += 1
                 Else
-                    BmpFileList(0).Add(CObj(zz))
+                    BmpFileList(0).Add(zz)
                     BmpFileCnt(0) += 1
                 End If
             End If
@@ -604,7 +597,6 @@ Friend Class TerrainContainer
         Dim LTid As Short, SubName As String, TerrainID As Short
         Dim tmpList As ArrayList, SubID As Short
         Dim graphicsRect As New Rectangle
-        Dim cgraphics As Graphics = Graphics.FromImage(TerrainBitmapField)
         graphicsRect.Width = 32 : graphicsRect.Height = 32
         graphicsRect.X = 0 : graphicsRect.Y = 0
         Dim localname As String
@@ -635,17 +627,15 @@ Friend Class TerrainContainer
         cgraphicsTarget.DrawImage(TB_Table.Item(RegistAList(LTid) + SubID), graphicsRect, 0, 0, 32, 32, GraphicsUnit.Pixel)
         frmMain.picCurrent.Refresh()
         frmMain.picTerrainBitmap.Refresh()
-        cgraphicsTarget.Dispose() : cgraphics.Dispose()
+        cgraphicsTarget.Dispose()
     End Sub
 
     Public Sub RegisterBitmap(ByVal ID As Short)
         Dim loop_cnt As Short
         Dim sflag As Boolean, select_path As String = ""
         Dim cselectNum As ArrayList = TerrainNumAList.Item(ID)
-        Dim cgraphicsTarget As Graphics = frmMain.guideLab.CreateGraphics
         Dim bar_len As Short = 220, ff_caption As String = "", ff_caption1 As String, ff_caption2 As String, ff_caption3 As String
         Dim bar_prog As Short = 0
-        Dim graphicsRect As New Rectangle
         Dim TerrainID As Short
         Loading.X = 128 : Loading.Size = 1
         frmMain.guideLab.Text = "マップチップ画像ローディング中"

@@ -45,7 +45,7 @@ Public Class ScenarioStartTests
     End Sub
 
     <Fact> Public Sub MapFileOpensWithItsChipsOnBothLayers()
-        Dim file As String = OpenScenario()
+        OpenScenario()
 
         Assert.Equal(Color.Red.ToArgb(), Pixel(MapBitmapField_Base, 1, 1))
         Assert.Equal(Color.Blue.ToArgb(), Pixel(MapBitmapField_Base, 2, 3))
