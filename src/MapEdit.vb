@@ -218,7 +218,7 @@ Module MapEdit
 	Public TITLE_EDIT_STR(1) As String
 
 	Public Sub Main()
-		Dim st1 As String
+		Dim fname As String
 		Static TitleStartTime As Integer
 		Static WaitSecond As Integer
 
@@ -331,15 +331,15 @@ Module MapEdit
 		' A quoted command line has its surrounding quotes dropped. Example: "C:\a.map" with
 		' quotes becomes C:\a.map.
 		If Left(Command(), 1) = """" Then
-			st1 = Mid(Command(), 2, Len(Command()) - 2)
+			fname = Mid(Command(), 2, Len(Command()) - 2)
 		Else
-			st1 = Command()
+			fname = Command()
 		End If
 
 
 		'引数があれば開く
-		If st1 <> "" And Len(Dir(st1)) > 0 Then
-			LoadMapData(st1)
+		If fname <> "" And Len(Dir(fname)) > 0 Then
+			LoadMapData(fname)
 		Else
 			'無題なら空のマップを作成してタイトルをセット
 			MapFileName = "無題"

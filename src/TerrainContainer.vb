@@ -104,14 +104,14 @@ Friend Class TerrainContainer
         TID = 0
         MaxTerrain = 0
         Dim j As Short
-        Const LC As Short = 240
-        Dim Lcnt As Short = 0
-        Const xx As Short = 108
+        Const BAR_LEN As Short = 240
+        Dim bar_prog As Short = 0
+        Const BAR_X As Short = 108
         Dim i As Short
         Dim max_block As Short, page_max As Short, x, y As Short
         Dim files As Short
         With Loading
-            .X = xx : .Size = 1
+            .X = BAR_X : .Size = 1
         End With
         RefreshBlock = True
         TC_List(0) = New ArrayList
@@ -242,9 +242,9 @@ Friend Class TerrainContainer
                 TerrainID = TDList.OrderedID(LoadID)
                 If TDList.IsFeatureAvailable(TerrainID, "エディタ非表示") Then Continue For
 
-                ' The progress bar width scales to LC pixels. Example: 30 of 120 terrains gives
-                ' 60.
-                Lcnt = Lcnt + 1 : Loading.Size = (Lcnt / TDList.Count) * LC
+                ' The progress bar width scales to BAR_LEN pixels. Example: 30 of 120 terrains
+                ' gives 60.
+                bar_prog = bar_prog + 1 : Loading.Size = (bar_prog / TDList.Count) * BAR_LEN
                 frmMain.guideLab.Refresh()
 
                 'ビットマップの登録を行う
@@ -493,7 +493,7 @@ Friend Class TerrainContainer
     End Sub
 
     Sub SearchMapChip(ByRef file_path As String, ByVal tno As Short)
-        Dim zz As Short
+        Dim selectNum As Short
         Dim FileName As String
         Dim condition As String
         Dim MapChip As WIN32_FIND_DATA
@@ -514,12 +514,12 @@ Friend Class TerrainContainer
             FileName = New String(MapChip.cFileName)
             FileName = Mid(FileName, 1, InStr(FileName, Chr(0)) - 1)
             'ファイル名称にマルチバイトが含まれている場合の回避
-            If LCase(FileName) Like LCase(TDList.Bitmap(order_id)) & "[-0-9]*.bmp" AndAlso Short.TryParse(Mid(FileName, Len(TDList.Bitmap(order_id)) + 1, Len(FileName) - Len(TDList.Bitmap(order_id)) - 4), zz) Then
-                If zz < 0 Then
-                    BmpFileList(1).Add(zz)
+            If LCase(FileName) Like LCase(TDList.Bitmap(order_id)) & "[-0-9]*.bmp" AndAlso Short.TryParse(Mid(FileName, Len(TDList.Bitmap(order_id)) + 1, Len(FileName) - Len(TDList.Bitmap(order_id)) - 4), selectNum) Then
+                If selectNum < 0 Then
+                    BmpFileList(1).Add(selectNum)
                     BmpFileCnt(1) += 1
                 Else
-                    BmpFileList(0).Add(zz)
+                    BmpFileList(0).Add(selectNum)
                     BmpFileCnt(0) += 1
                 End If
             End If
@@ -530,11 +530,11 @@ Friend Class TerrainContainer
 
     Public Sub SelectTerrainType(ByRef Name As String, Optional ByRef Page As Short = 0)
         'セレクトされたファイル名の決定を行う
-        Dim Cterrain As Short = 0, selected_pos As Short = 0, Tconfig As Short = 0, Item_No As Short = 0
+        Dim Cterrain As Short = 0, selected_pos As Short = 0, config_no As Short = 0, Item_No As Short = 0
         Dim cgraphicsTarget As Graphics = Graphics.FromImage(TerrainBitmapField)
         Dim graphicsRect As New Rectangle
         Dim cx, cy, zno As Short, modname As String
-        Dim CmpT As TerrainSelectList
+        Dim select_list As TerrainSelectList
         graphicsRect.Width = 32 : graphicsRect.Height = 32
 
         'どのコンフィグリストを参照するかを決定する
@@ -548,18 +548,18 @@ Friend Class TerrainContainer
 
         Cterrain = TerrainNameList.Item(Name)
         selected_pos = TDList.OrderedID(TerrainListID.Item(Cterrain))
-        If SelectTypeConfig Then Tconfig = SELECT_LOCAL
-        CmpT = TC_List(Tconfig).Item(Cterrain)
+        If SelectTypeConfig Then config_no = SELECT_LOCAL
+        select_list = TC_List(config_no).Item(Cterrain)
 
         CurrentTerrain = Cterrain
         ' Page is a relative step, and paging wraps at both ends. Example: with Max 2, page 2 plus
         ' 1 gives 0, and page 0 minus 1 gives 2.
         CurrentPage = CurrentPage + Page
 
-        If CurrentPage > CmpT.Max Then
+        If CurrentPage > select_list.Max Then
             CurrentPage = 0
         ElseIf CurrentPage < 0 Then
-            CurrentPage = CmpT.Max
+            CurrentPage = select_list.Max
         End If
 
         Item_No = 0
@@ -569,7 +569,7 @@ Friend Class TerrainContainer
             ' Cells are drawn row-major at 32 pixels each, so zno 13 is cell (1, 2) at pixel (32,
             ' 64). Cells holding NO_FILE stay in the control color.
             cx = zno Mod SELECT_WINDOW_X : cy = zno \ SELECT_WINDOW_X
-            Item_No = CmpT.Number(CurrentPage, cx, cy)
+            Item_No = select_list.Number(CurrentPage, cx, cy)
             If Item_No <> NO_FILE Then
                 graphicsRect.X = cx * 32 : graphicsRect.Y = cy * 32
                 cgraphicsTarget.DrawImage(GetTerrainBitmap(Cterrain, Item_No), graphicsRect, 0, 0, 32, 32, GraphicsUnit.Pixel)
@@ -577,7 +577,7 @@ Friend Class TerrainContainer
         Next zno
 
         ' Pages are shown 1-based.
-        frmMain.labChipType.Text = TDList.Name(selected_pos) & "(" & CurrentPage + 1 & "/" & CmpT.Max + 1 & ")"
+        frmMain.labChipType.Text = TDList.Name(selected_pos) & "(" & CurrentPage + 1 & "/" & select_list.Max + 1 & ")"
         frmMain.labChipBitmap.Text = TDList.Bitmap(selected_pos)
         frmMain.labTerrainAb.Text = TDList.FeatureAllData(selected_pos)
         frmMain.labTerrainType.Text = "ﾀｲﾌﾟ:" & TDList.TerrainClass(selected_pos)
@@ -634,7 +634,7 @@ Friend Class TerrainContainer
         Dim loop_cnt As Short
         Dim sflag As Boolean, select_path As String = ""
         Dim cselectNum As ArrayList = TerrainNumAList.Item(ID)
-        Dim bar_len As Short = 220, ff_caption As String = "", ff_caption1 As String, ff_caption2 As String, ff_caption3 As String
+        Dim bar_len As Short = 220, bitmap_name As String = "", FileName1 As String, FileName2 As String, FileName3 As String
         Dim bar_prog As Short = 0
         Dim TerrainID As Short
         Loading.X = 128 : Loading.Size = 1
@@ -646,7 +646,7 @@ Friend Class TerrainContainer
         'ビットマップを関連付ける。
         RegistAList(ID) = BitmapIDCounter
         TerrainID = TDList.OrderedID(TerrainListID.Item(ID))
-        ff_caption = TDList.Bitmap(TerrainID)
+        bitmap_name = TDList.Bitmap(TerrainID)
         For loop_cnt = 0 To cselectNum.Count - 1
             bar_prog = bar_prog + 1
             Loading.Size = (bar_prog / cselectNum.Count) * bar_len
@@ -655,20 +655,20 @@ Friend Class TerrainContainer
             ' folder: the subfolder with a zero-padded name, the plain zero-padded name, then the
             ' unpadded name. Example for bitmap "plain" and chip 5: "plain\plain0005.bmp",
             ' "plain0005.bmp", "plain5.bmp".
-            ff_caption1 = ff_caption & "\" & ff_caption & VB6.Format(cselectNum.Item(loop_cnt), "0000") & ".bmp"
-            ff_caption2 = ff_caption & VB6.Format(cselectNum.Item(loop_cnt), "0000") & ".bmp"
-            ff_caption3 = ff_caption & VB6.Format(cselectNum.Item(loop_cnt), "") & ".bmp"
+            FileName1 = bitmap_name & "\" & bitmap_name & VB6.Format(cselectNum.Item(loop_cnt), "0000") & ".bmp"
+            FileName2 = bitmap_name & VB6.Format(cselectNum.Item(loop_cnt), "0000") & ".bmp"
+            FileName3 = bitmap_name & VB6.Format(cselectNum.Item(loop_cnt), "") & ".bmp"
             sflag = False
             If MapBitmapPath <> "" Then
                 'マップ設定がディレクトリ未設定ならパスを抜ける
-                If Len(Dir(MapBitmapPath & "\" & ff_caption1, FileAttribute.Normal)) > 0 Then
-                    select_path = MapBitmapPath & ff_caption1
+                If Len(Dir(MapBitmapPath & "\" & FileName1, FileAttribute.Normal)) > 0 Then
+                    select_path = MapBitmapPath & FileName1
                     sflag = True
-                ElseIf Len(Dir(MapBitmapPath & "\" & ff_caption2, FileAttribute.Normal)) > 0 Then
-                    select_path = MapBitmapPath & ff_caption2
+                ElseIf Len(Dir(MapBitmapPath & "\" & FileName2, FileAttribute.Normal)) > 0 Then
+                    select_path = MapBitmapPath & FileName2
                     sflag = True
-                ElseIf Len(Dir(MapBitmapPath & ff_caption3, FileAttribute.Normal)) > 0 Then
-                    select_path = MapBitmapPath & ff_caption3
+                ElseIf Len(Dir(MapBitmapPath & FileName3, FileAttribute.Normal)) > 0 Then
+                    select_path = MapBitmapPath & FileName3
                     sflag = True
                 End If
             End If
@@ -676,14 +676,14 @@ Friend Class TerrainContainer
             'マップ側でセットされていなかったので
             'フォルダを確認してビットマップを取得
             If sflag = False Then
-                If Len(Dir(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & ff_caption1, FileAttribute.Normal)) > 0 Then
-                    select_path = My.Application.Info.DirectoryPath & "\Bitmap\Map\" & ff_caption1
+                If Len(Dir(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName1, FileAttribute.Normal)) > 0 Then
+                    select_path = My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName1
                     sflag = True
-                ElseIf Len(Dir(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & ff_caption2, FileAttribute.Normal)) > 0 Then
-                    select_path = My.Application.Info.DirectoryPath & "\Bitmap\Map\" & ff_caption2
+                ElseIf Len(Dir(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName2, FileAttribute.Normal)) > 0 Then
+                    select_path = My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName2
                     sflag = True
-                ElseIf Len(Dir(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & ff_caption3, FileAttribute.Normal)) > 0 Then
-                    select_path = My.Application.Info.DirectoryPath & "\Bitmap\Map\" & ff_caption3
+                ElseIf Len(Dir(My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName3, FileAttribute.Normal)) > 0 Then
+                    select_path = My.Application.Info.DirectoryPath & "\Bitmap\Map\" & FileName3
                     sflag = True
                 End If
             End If
