@@ -3,8 +3,8 @@ Imports System.IO
 Imports Microsoft.VisualBasic.Compatibility
 
 ''' <summary>
-''' Every per-entry collection here (TC_List(0), TC_List(1), TerrainNumAList, TerrainListID,
-''' RegistAList and the combo box items) is indexed by the same entry number TID. TID is assigned in
+''' Every per-entry collection here (both TC_List lists, TerrainNumAList, TerrainListID, RegistAList
+''' and the combo box items) is indexed by the same entry number TID. TID is assigned in
 ''' the order entries are added in MakeTerrainList. One terrain yields up to two entries: one for
 ''' chip numbers 0 and above, and one "(ローカル)" entry for negative numbers.
 ''' </summary>
@@ -31,8 +31,9 @@ Friend Class TerrainContainer
     Private BmpFileList(1) As ArrayList
     Private BmpFileCnt(1) As Short
     ''' <summary>
-    ''' TC_List(SELECT_APP) holds pages laid out from the found chip numbers. TC_List(SELECT_LOCAL)
-    ''' holds pages from SelectConfig.txt, or the same layout when no such file exists.
+    ''' TC_List(SELECT_FILENUM) holds pages laid out from the found chip numbers.
+    ''' TC_List(SELECT_CONFIG) holds pages from SelectConfig.txt, or the same layout when no such
+    ''' file exists.
     ''' </summary>
     Private TC_List(1) As ArrayList
     Private TB_Table As New ArrayList
@@ -64,7 +65,7 @@ Friend Class TerrainContainer
         Dim config_no As Short = 0
         ' With menu item 7 checked, the SelectConfig.txt pages are used instead of the file-number
         ' pages.
-        If frmMain._mnuDisplayItem_7.Checked = True Then config_no = 1
+        If frmMain._mnuDisplayItem_7.Checked = True Then config_no = SELECT_CONFIG
         Dim tmp_list As TerrainContainer.TerrainSelectList = TC_List(config_no).Item(CurrentTerrain)
         GetTerrainChipNumber = tmp_list.Number(CurrentPage, x, y)
     End Function
@@ -114,8 +115,8 @@ Friend Class TerrainContainer
             .X = BAR_X : .Size = 1
         End With
         RefreshBlock = True
-        TC_List(0) = New ArrayList
-        TC_List(1) = New ArrayList
+        TC_List(SELECT_FILENUM) = New ArrayList
+        TC_List(SELECT_CONFIG) = New ArrayList
         frmMain.guideLab.Text = "地形データローディング中"
         Loading.Visible = True
 
@@ -174,8 +175,8 @@ Friend Class TerrainContainer
         End If
 
         '初期化
-        TC_List(0).Clear()
-        TC_List(1).Clear()
+        TC_List(SELECT_FILENUM).Clear()
+        TC_List(SELECT_CONFIG).Clear()
         TB_Table.Clear()
         ReDim RegistAList(0)
         TerrainNumAList.Clear()
@@ -367,7 +368,7 @@ Friend Class TerrainContainer
                                 page_max = page_max + 1 : x = x + 1
                             Next j
                         Next i
-                        TC_List(0).Add(tmp_select_list)
+                        TC_List(SELECT_FILENUM).Add(tmp_select_list)
 
                         'ローカル config の地形ページは未登録ならば論理アドレスを参照する
                         If files = 0 Then
@@ -378,7 +379,8 @@ Friend Class TerrainContainer
                             SelectFile = Dir(MapBitmapPath & "\" & TDList.Bitmap(TerrainID) & "\SelectConfig.txt", FileAttribute.Normal)
                         End If
                         ' Without SelectConfig.txt, tmp_select_list still holds the pages just
-                        ' built, so TC_List(1) gets the same layout as TC_List(0).
+                        ' built, so TC_List(SELECT_CONFIG) gets the same layout as
+                        ' TC_List(SELECT_FILENUM).
                         If Len(SelectFile) > 0 Then
                             SubChipFileList.Clear()
                             Using stream_reader As New StreamReader(SelectConfig, System.Text.Encoding.GetEncoding("Shift-JIS"))
@@ -426,7 +428,7 @@ Friend Class TerrainContainer
                         End If
 
                         '地形ページをローカル地形データに登録する
-                        TC_List(1).Add(tmp_select_list)
+                        TC_List(SELECT_CONFIG).Add(tmp_select_list)
                         TID = TID + 1
                     End If
                     files = files + 1
@@ -548,7 +550,7 @@ Friend Class TerrainContainer
 
         Cterrain = TerrainNameList.Item(Name)
         selected_pos = TDList.OrderedID(TerrainListID.Item(Cterrain))
-        If SelectTypeConfig Then config_no = SELECT_LOCAL
+        If SelectTypeConfig Then config_no = SELECT_CONFIG
         select_list = TC_List(config_no).Item(Cterrain)
 
         CurrentTerrain = Cterrain
